@@ -7,7 +7,7 @@ Imports System.Web
 Partial Class passwords_discovery_default
     Inherits System.Web.UI.Page
 
-    Public Sub New()
+    Protected Sub Page_Init(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Init
         AddHandler RadGrid1.ItemDataBound, AddressOf RadGrid1_ItemDataBound
     End Sub
 
@@ -100,6 +100,28 @@ Partial Class passwords_discovery_default
 
         Dim javaScript As String = "displayPopupMessage('Grid Settings Successfully Saved.');"
         ScriptManager.RegisterStartupScript(CType(Me, Page), Me.GetType(), "runJavaScript", javaScript.ToString, True)
+
+    End Sub
+
+    Protected Sub RadGrid1_ItemDataBound(ByVal sender As Object, ByVal e As Telerik.Web.UI.GridItemEventArgs)
+
+        ' Only data rows carry a data item; the header and pager rows are skipped.
+        If e.Item.DataItem IsNot Nothing Then
+
+            Dim job As DataRowView = e.Item.DataItem
+            Dim editLink As LinkButton = e.Item.FindControl("EditLink")
+
+            For Each item As MenuItem In CType(e.Item.FindControl("RadMenu1"), RadMenu).Items
+                item.Value = String.Join("¿", job.Row.ItemArray)
+            Next
+
+            editLink.CommandArgument = job("DiscoveryJobID") & "¿" & job("JobType")
+
+            If Session("PassiveNode") = True Then
+                DisableLinkButton(editLink)
+            End If
+
+        End If
 
     End Sub
 
