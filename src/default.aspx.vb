@@ -55,7 +55,7 @@ Partial Class passwords_discovery_default
 
             ' The argument is the job ID and the job type joined by "¿". It needs at least two
             ' parts, or reading index 1 fails.
-            Dim arrCommand() As String = e.CommandArgument.ToString.Split(CType("¿", Char))
+            Dim arrCommand() As String = e.CommandArgument.ToString.Split("¿"c)
             Session("JobType") = arrCommand(1)
 
             If arrCommand(1) = "Hosts" Then
@@ -99,7 +99,7 @@ Partial Class passwords_discovery_default
         GridActionsComboBox.SelectedValue = "Grid Layout Actions..."
 
         Dim javaScript As String = "displayPopupMessage('Grid Settings Successfully Saved.');"
-        ScriptManager.RegisterStartupScript(CType(Me, Page), Me.GetType(), "runJavaScript", javaScript.ToString, True)
+        ScriptManager.RegisterStartupScript(Me, Me.GetType(), "runJavaScript", javaScript, True)
 
     End Sub
 
@@ -129,7 +129,7 @@ Partial Class passwords_discovery_default
 
         ' The item value is "¿"-separated. Indices 0, 1, 2, 4 and 5 are read, so it needs at least
         ' six parts.
-        Dim value() As String = e.Item.Value.ToString.Split(CType("¿", Char))
+        Dim value() As String = e.Item.Value.Split("¿"c)
         Dim jobType As String = "", viewDiscoveryJobHistoryURL As String, adminPermissionsURL As String
 
         ' This is a case-insensitive match on "account". The resulting type is only used in the
